@@ -1126,7 +1126,7 @@ Public Class WebService
             cmdSQL = "select  familia.nome_familia from familia where  familia.nome_familia ='" + Replace(nome, "'", "''") + "'"
             Dim comando As New OracleCommand(cmdSQL, conexao)
             'executa o comando 
-            resultado = comando.ExecuteNonQuery()
+            resultado = New OracleDataAdapter(comando).Fill(New DataSet())
             Return resultado
         Catch ex As Exception
             'devolve 2 para o C# validar a excapçao
@@ -1242,7 +1242,7 @@ Public Class WebService
 
         Try
             conexao.Open()
-            comando = New OracleCommand("select username,nome_familia,nome, morada, localidade,codigo_postal, telefone, email, permisoes,seg_nome_familia, numero_membros  from familia,utilizador_bda where utilizador_bda.nome_familia=familia.nome_familia and familia.nome_familia='" + Replace(id_familia, "'", "''") + "'", conexao)
+            comando = New OracleCommand("select username,familia.nome_familia,nome, morada, localidade,codigo_postal, telefone, email, permisoes,seg_nome_familia, numero_membros  from familia,utilizador_bda where utilizador_bda.nome_familia=familia.nome_familia and familia.nome_familia='" + Replace(id_familia, "'", "''") + "'", conexao)
             da.SelectCommand = comando
             da.Fill(ds)
 
