@@ -20,6 +20,7 @@ stop() {
     rm -rf "$run"
 }
 trap stop EXIT
+trap "exit 1" INT TERM
 mkdir "$run/pg" && chown postgres "$run/pg"
 su postgres -c "$pg/initdb -D $run/pg -A trust -U postgres" >/dev/null
 su postgres -c "$pg/pg_ctl -D $run/pg -o '-h 127.0.0.1 -p 55432 -k $run/pg' -l $run/pg/log -w start" >/dev/null
