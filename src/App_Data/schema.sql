@@ -1,5 +1,5 @@
--- The budget service's tables, and the stored procedures and functions WebService.vb calls,
--- named and with parameters as it binds them.
+-- The budget service's tables, and the stored procedures and functions WebService.vb calls, named and with
+-- parameters as it binds them; PostgreSQL stands in for the Oracle server, so they are written in PL/pgSQL.
 
 create table familia (
     nome_familia text primary key,
