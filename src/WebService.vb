@@ -1270,7 +1270,8 @@ Public Class WebService
 
         Try
             conexao.Open()
-            comando = New OracleCommand("exectue f_devolve_despesas('" + Replace(id_utilizador, "'", "''") + "'", conexao)
+            comando = New OracleCommand("select * from f_devolve_despesas(:id_utilizador)", conexao)
+            comando.Parameters.AddWithValue("id_utilizador", id_utilizador)
             da.SelectCommand = comando
             da.Fill(ds)
 

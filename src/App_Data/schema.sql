@@ -199,6 +199,11 @@ begin
     return query select * from despesas where username = p_i_username order by id_gastos;
 end $$;
 
+create function f_devolve_despesas(pi_username text) returns setof despesas language plpgsql as $$
+begin
+    return query select * from proc_despesas_utilizador(pi_username);
+end $$;
+
 create function proc_despesas_local(p_i_username text, pi_local integer) returns setof despesas language plpgsql as $$
 begin
     return query select * from proc_despesas_utilizador(p_i_username) where id_local_despesa = pi_local;
