@@ -214,7 +214,7 @@ Public Class WebService
 
 #End Region
 
-#Region "Utilizador11"
+#Region "Familia"
 
     <WebMethod()> _
     Public Function CriarFamilia(PI_NOME_FAMILIA As String, PI_SEG_NOME As String, PI_PASSWORD As String, PI_NUM_MEMBROS As Integer) As Integer
